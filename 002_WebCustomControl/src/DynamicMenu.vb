@@ -1,0 +1,175 @@
+Imports System.Data
+Imports System.Data.OleDb
+Imports System.Xml
+Imports System.Web
+Imports System.Web.UI
+Imports System.Web.UI.WebControls
+Imports System.Drawing
+Public Class DynamicMenuBar
+  Inherits Control
+  Private _Tbl As New Table
+  Private _FixedBackColor As Color = Color.Transparent
+  Private _FixedForeColor As Color = Color.Black
+  Private _XmlSource As String
+  Private _target As String
+  Sub New()
+	With _Tbl
+	  .CellPadding = 0
+	  .GridLines = GridLines.None
+	  .Rows.Add(New TableRow)
+	  .Rows(0).Cells.Add(New TableCell)
+	  .Rows(0).Cells(0).Text = Me.GetType.Name
+	End With
+	_target = ""
+  End Sub
+  Protected Overrides Sub OnUnload(ByVal e As EventArgs)
+	MyBase.OnUnload(e)
+	If Not _Tbl Is Nothing Then
+	  _Tbl.Dispose()
+	  _Tbl = Nothing
+	End If
+  End Sub
+  Public Property FixedBackColor() As Color
+	Get
+	  Return _FixedBackColor
+	End Get
+	Set(ByVal Value As Color)
+	  _FixedBackColor = Value
+	End Set
+  End Property
+  Public Property FixedForeColor() As Color
+	Get
+	  Return _FixedForeColor
+	End Get
+	Set(ByVal Value As Color)
+	  _FixedForeColor = Value
+	End Set
+  End Property
+  Public Property Target() As String
+	Get
+	  Return _target
+	End Get
+	Set(ByVal Value As String)
+	  _target = Value
+	End Set
+  End Property
+  Property XmlSource() As String
+	Get
+	  Return _XmlSource
+	End Get
+	Set(ByVal Value As String)
+	  _XmlSource = Value
+	End Set
+  End Property
+  Private Sub CreateTable()
+	If XmlSource = "" Then
+	  Exit Sub
+	End If
+	Dim ds As DataSet = New DataSet()
+	Dim dt As DataTable = New DataTable()
+	Try
+	  ds.ReadXml(Page.Server.MapPath(XmlSource))
+	  dt = ds.Tables(0)
+	  With _Tbl
+		.Rows.Clear()
+		.Rows.Add(New TableRow)
+		Dim cell As DataRow
+		For Each cell In dt.Rows
+		  Dim tr As TableRow = New TableRow()
+		  Dim sb As New System.Text.StringBuilder
+		  Dim ci As Integer = tr.Cells.Add(New TableCell())
+		  sb.Append("<a href=""" & HttpUtility.HtmlAttributeEncode(Convert.ToString(cell("Link"))) & """ ")
+		  If _target <> "" Then
+			sb.Append(" Target=""" & HttpUtility.HtmlAttributeEncode(_target) & """ ")
+		  End If
+		  sb.Append(">")
+		  sb.Append(HttpUtility.HtmlEncode(Convert.ToString(cell("Text"))))
+		  sb.Append("</a>")
+		  tr.Cells(ci).Text = sb.ToString
+		  tr.Cells(ci).HorizontalAlign = HorizontalAlign.Center
+		  tr.Cells(ci).BackColor = FixedBackColor
+		  tr.Cells(ci).ForeColor = FixedForeColor
+		  .Rows.Add(tr)
+		Next
+	  End With
+	Finally
+	  dt.Dispose()
+	  ds.Dispose()
+	  dt = Nothing
+	  ds = Nothing
+	End Try
+  End Sub
+  Protected Overrides Sub Render(ByVal writer As System.Web.UI.HtmlTextWriter)
+	CreateTable()
+	_Tbl.RenderControl(writer)
+  End Sub
+  Public Sub SetXMLMenu(ByVal ItemID As String)
+	Dim tmp As DynamicMenuBuilder
+	tmp = New DynamicMenuBuilder(Page.Server.MapPath(XmlSource))
+	tmp.SetMenu(ItemID)
+	tmp = Nothing
+  End Sub
+  Protected Overrides Sub OnPreRender(ByVal e As EventArgs)
+	Dim FilePath As String = Page.Request.FilePath
+	SetXMLMenu(FilePath)
+  End Sub
+End Class
+
+Public Class DynamicMenuBuilder
+  Private DB As OleDbConnection
+  Private _XmlSource As String
+  Sub New(ByVal XmlSource As String)
+	Dim constr As String = "Provider=""Microsoft.Jet.OLEDB.4.0"";Data Source=""C:\DB\User.mdb"";"
+	Try
+	  DB = New OleDbConnection(constr)
+	  _XmlSource = XmlSource
+	  If _XmlSource = "" Then
+		Throw New Exception("URLを指定してください")
+	  End If
+	Catch Excp As Exception
+	  DB.Close()
+	  DB.Dispose()
+	  Throw Excp
+	End Try
+  End Sub
+  Public Sub SetMenu(ByVal AppID As String)
+	Dim MenuSQL As String
+	Dim da As OleDbDataAdapter
+	Dim tbl As New DataTable
+	MenuSQL = "select * from MENUINFO where MENUID=?"
+	da = New OleDbDataAdapter(MenuSQL, DB)
+	Dim ds As New DataSet()
+	Try
+	  Dim Xdoc As New XmlDocument()
+	  Xdoc.XmlResolver = Nothing
+	  Xdoc.Load(_XmlSource)
+	  If DB.State = ConnectionState.Closed Then
+		DB.Open()
+	  End If
+	  da = New OleDbDataAdapter(MenuSQL, DB)
+	  da.SelectCommand.Parameters.AddWithValue("@MENUID", If(AppID, String.Empty))
+	  da.Fill(tbl)
+	  If tbl.Rows.Count <= 0 Then
+		Exit Sub
+	  End If
+	  Xdoc.Item("Items").RemoveAll()
+	  Dim PL As XmlNode
+	  PL = Xdoc.Item("Items")
+	  Dim cell As DataRow
+	  For Each cell In tbl.Rows
+		Dim Elm As XmlElement
+		Elm = Xdoc.CreateElement("Item")
+		Elm.SetAttribute("Text", cell("Text"))
+		Elm.SetAttribute("Link", cell("Link"))
+		PL.AppendChild(Elm)
+	  Next
+	  Xdoc.Save(_XmlSource)
+	Catch Excp As Exception
+	  Throw Excp
+	Finally
+	  DB.Close()
+	  tbl.Dispose()
+	  da.Dispose()
+	End Try
+  End Sub
+End Class
