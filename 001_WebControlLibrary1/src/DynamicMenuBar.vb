@@ -91,7 +91,8 @@ Public Class DynamicMenuBar
                 Dim oTr As New TableRow
                 Dim sHtml As New StringBuilder
 
-                Dim idxClCollection As Integer = oTr.Cells.Add(New TableCell)
+                oTr.Cells.Add(New TableCell)
+                Dim idxClCollection As Integer = oTr.Cells.Count - 1
 
                 sHtml.Append("<a href=""" + oDr("Link") + """ ")
 

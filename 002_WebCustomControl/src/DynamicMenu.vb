@@ -77,7 +77,8 @@ Public Class DynamicMenuBar
 		For Each cell In dt.Rows
 		  Dim tr As TableRow = New TableRow()
 		  Dim sb As New System.Text.StringBuilder
-		  Dim ci As Integer = tr.Cells.Add(New TableCell())
+		  tr.Cells.Add(New TableCell())
+		  Dim ci As Integer = tr.Cells.Count - 1
 		  sb.Append("<a href=""" & HttpUtility.HtmlAttributeEncode(Convert.ToString(cell("Link"))) & """ ")
 		  If _target <> "" Then
 			sb.Append(" Target=""" & HttpUtility.HtmlAttributeEncode(_target) & """ ")
