@@ -38,6 +38,25 @@ Public Class ControlTests
   End Sub
 
   <Fact>
+  Sub TableViewTakesTheTableOfADataSetAndTheRowsOfADataView()
+	Dim Data As New DataTable()
+	Data.Columns.Add("Name", GetType(String))
+	Data.Rows.Add("Ann")
+	Data.Rows.Add("Bob")
+	Dim Tables As New DataSet()
+	Tables.Tables.Add(Data)
+	Dim FromSet As New WebCustomControl.TableView()
+	FromSet.DataSource = Tables
+	FromSet.DataBind()
+	Assert.Contains(">2</td><td align=""left"">Bob</td>", Render(FromSet))
+	Dim FromView As New WebCustomControl.TableView()
+	FromView.DataSource = New DataView(Data, "Name = 'Bob'", "", DataViewRowState.CurrentRows)
+	FromView.DataBind()
+	Assert.Contains(">1</td><td align=""left"">Bob</td>", Render(FromView))
+	Assert.Equal(1L, FromView.RowCount)
+  End Sub
+
+  <Fact>
   Sub XmlMenuWithoutXmlSourceRendersItsPlaceholder()
 	Assert.Matches("<tr>\s*<td>DynamicMenuBar</td>\s*</tr>", Render(New WebControlLibrary1.DynamicMenuBar()))
   End Sub

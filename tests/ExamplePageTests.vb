@@ -67,6 +67,12 @@ Public Class ExamplePageTests
   End Sub
 
   <Fact>
+  Sub DatabaseMenuStaysWholeWhenPagesAreAskedForAtOnce()
+	Dim Pages As String() = Enumerable.Range(0, 40).AsParallel().WithDegreeOfParallelism(4).Select(Function(I) Host.Request(Nothing)).ToArray()
+	Assert.All(Pages, Sub(Html) Assert.Contains(">News</a>", Html))
+  End Sub
+
+  <Fact>
   Sub TableViewShowsThePageTable()
 	Assert.Matches(">1</td><td align=""left"">Apple</td><td align=""right"">3</td>", Host.Request(Nothing))
   End Sub

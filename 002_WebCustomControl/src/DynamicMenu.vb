@@ -12,6 +12,8 @@ Public Class DynamicMenuBar
   Private _FixedForeColor As Color = Color.Black
   Private _XmlSource As String
   Private _target As String
+  Private Shared _XmlLock As New Object
+  Private _Locked As Boolean
   Sub New()
 	With _Tbl
 	  .CellPadding = 0
@@ -27,6 +29,10 @@ Public Class DynamicMenuBar
 	If Not _Tbl Is Nothing Then
 	  _Tbl.Dispose()
 	  _Tbl = Nothing
+	End If
+	If _Locked Then
+	  Threading.Monitor.Exit(_XmlLock)
+	  _Locked = False
 	End If
   End Sub
   Public Property FixedBackColor() As Color
@@ -111,6 +117,12 @@ Public Class DynamicMenuBar
 	tmp = Nothing
   End Sub
   Protected Overrides Sub OnPreRender(ByVal e As EventArgs)
+	MyBase.OnPreRender(e)
+	If XmlSource = "" Then
+	  Exit Sub
+	End If
+	'書き換えたファイルを読み終えるまで他のページに書き換えさせない
+	Threading.Monitor.Enter(_XmlLock, _Locked)
 	Dim FilePath As String = Page.Request.FilePath
 	SetXMLMenu(FilePath)
   End Sub

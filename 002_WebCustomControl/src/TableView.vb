@@ -66,6 +66,10 @@ Public Class TableView
   Private Sub SetDataSourceToDataTable(ByVal Source As Object, ByRef Tbl As DataTable)
 	If Source.GetType Is GetType(DataTable) Then
 	  Tbl = CType(Source, DataTable)
+	ElseIf TypeOf Source Is DataView Then
+	  Tbl = CType(Source, DataView).ToTable()
+	ElseIf TypeOf Source Is DataSet Then
+	  Tbl = CType(Source, DataSet).Tables(0)
 	Else
 	  Tbl = CType(Source, DataTable)
 	End If
