@@ -9,7 +9,7 @@ Module TestDatabase
 	Directory.CreateDirectory(Folder & "/DB")
 	Using Db As New Mono.Data.Sqlite.SqliteConnection("Data Source=" & Folder & "/DB/User.mdb")
 	  Db.Open()
-	  Dim Sql As String = File.ReadAllText(Repo & "/002_WebCustomControl/db/User.sql") & File.ReadAllText(Repo & "/example/rows.sql") &
+	  Dim Sql As String = File.ReadAllText(Repo & "/WebCustomControl/db/User.sql") & File.ReadAllText(Repo & "/example/rows.sql") &
 		"INSERT INTO LOGININFO VALUES ('tester', 'secret'); INSERT INTO MENUINFO VALUES ('/menu.aspx', 'Top', 'top.aspx'), ('/menu.aspx', 'Mail', 'mail.aspx');"
 	  Using Command As New Mono.Data.Sqlite.SqliteCommand(Sql, Db)
 		Command.ExecuteNonQuery()
