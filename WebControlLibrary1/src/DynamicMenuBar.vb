@@ -83,7 +83,6 @@ Public Class DynamicMenuBar
             _Tbl.Rows.Clear()
             _Tbl.Rows.Add(New System.Web.UI.WebControls.TableRow)
 
-            Dim HyperlinkText As String
             Dim oDr As Data.DataRow
 
             For Each oDr In oDt.Rows

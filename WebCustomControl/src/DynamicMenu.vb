@@ -151,7 +151,6 @@ Public Class DynamicMenuBuilder
 	Dim tbl As New DataTable
 	MenuSQL = "select * from MENUINFO where MENUID=?"
 	da = New OleDbDataAdapter(MenuSQL, DB)
-	Dim ds As New DataSet()
 	Try
 	  Dim Xdoc As New XmlDocument()
 	  Xdoc.XmlResolver = Nothing
@@ -159,7 +158,6 @@ Public Class DynamicMenuBuilder
 	  If DB.State = ConnectionState.Closed Then
 		DB.Open()
 	  End If
-	  da = New OleDbDataAdapter(MenuSQL, DB)
 	  da.SelectCommand.Parameters.AddWithValue("@MENUID", If(AppID, String.Empty))
 	  da.Fill(tbl)
 	  If tbl.Rows.Count <= 0 Then

@@ -6,7 +6,6 @@ Imports System.Drawing
 Public Class TableView
   Inherits Control
   Private _Tbl As New Table
-  Private _RowCount As Long = 0
   Private _FixedBackColor As Color = Color.Blue
   Private _FixedForeColor As Color = Color.White
   Private _DataSource As Object

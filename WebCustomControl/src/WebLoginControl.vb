@@ -117,7 +117,6 @@ Public Class LoginCheck
 	  If DB.State = ConnectionState.Closed Then
 		DB.Open()
 	  End If
-	  da = New OleDbDataAdapter(sql, DB)
 	  da.SelectCommand.Parameters.AddWithValue("@USERID", If(_UsrID, String.Empty))
 	  da.SelectCommand.Parameters.AddWithValue("@PASSWORD", If(_Pwd, String.Empty))
 	  da.Fill(tbl)
