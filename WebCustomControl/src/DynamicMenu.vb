@@ -79,18 +79,18 @@ Public Class DynamicMenuBar
 	  With _Tbl
 		.Rows.Clear()
 		.Rows.Add(New TableRow)
-		Dim cell As DataRow
-		For Each cell In dt.Rows
+		Dim row As DataRow
+		For Each row In dt.Rows
 		  Dim tr As TableRow = New TableRow()
 		  Dim sb As New System.Text.StringBuilder
 		  tr.Cells.Add(New TableCell())
 		  Dim ci As Integer = tr.Cells.Count - 1
-		  sb.Append("<a href=""" & HttpUtility.HtmlAttributeEncode(Convert.ToString(cell("Link"))) & """ ")
+		  sb.Append("<a href=""" & HttpUtility.HtmlAttributeEncode(Convert.ToString(row("Link"))) & """ ")
 		  If _target <> "" Then
 			sb.Append(" Target=""" & HttpUtility.HtmlAttributeEncode(_target) & """ ")
 		  End If
 		  sb.Append(">")
-		  sb.Append(HttpUtility.HtmlEncode(Convert.ToString(cell("Text"))))
+		  sb.Append(HttpUtility.HtmlEncode(Convert.ToString(row("Text"))))
 		  sb.Append("</a>")
 		  tr.Cells(ci).Text = sb.ToString
 		  tr.Cells(ci).HorizontalAlign = HorizontalAlign.Center
@@ -111,10 +111,10 @@ Public Class DynamicMenuBar
 	_Tbl.RenderControl(writer)
   End Sub
   Public Sub SetXMLMenu(ByVal ItemID As String)
-	Dim tmp As DynamicMenuBuilder
-	tmp = New DynamicMenuBuilder(Page.Server.MapPath(XmlSource))
-	tmp.SetMenu(ItemID)
-	tmp = Nothing
+	Dim builder As DynamicMenuBuilder
+	builder = New DynamicMenuBuilder(Page.Server.MapPath(XmlSource))
+	builder.SetMenu(ItemID)
+	builder = Nothing
   End Sub
   Protected Overrides Sub OnPreRender(ByVal e As EventArgs)
 	MyBase.OnPreRender(e)
@@ -164,15 +164,15 @@ Public Class DynamicMenuBuilder
 		Exit Sub
 	  End If
 	  Xdoc.Item("Items").RemoveAll()
-	  Dim PL As XmlNode
-	  PL = Xdoc.Item("Items")
-	  Dim cell As DataRow
-	  For Each cell In tbl.Rows
+	  Dim ItemsNode As XmlNode
+	  ItemsNode = Xdoc.Item("Items")
+	  Dim row As DataRow
+	  For Each row In tbl.Rows
 		Dim Elm As XmlElement
 		Elm = Xdoc.CreateElement("Item")
-		Elm.SetAttribute("Text", cell("Text"))
-		Elm.SetAttribute("Link", cell("Link"))
-		PL.AppendChild(Elm)
+		Elm.SetAttribute("Text", row("Text"))
+		Elm.SetAttribute("Link", row("Link"))
+		ItemsNode.AppendChild(Elm)
 	  Next
 	  Xdoc.Save(_XmlSource)
 	Catch Excp As Exception

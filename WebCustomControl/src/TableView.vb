@@ -92,25 +92,25 @@ Public Class TableView
 		.Rows(0).Cells(0).BackColor = FixedBackColor
 		.Rows(0).Cells(0).ForeColor = FixedForeColor
 	  End If
-	  Dim i1 As Long
-	  For i1 = 0 To Tbl.Rows.Count - 1
+	  Dim iRow As Long
+	  For iRow = 0 To Tbl.Rows.Count - 1
 		.Rows.Add(New TableRow)
-		Dim i2 As Integer
-		For i2 = 0 To Tbl.Columns.Count - 1
-		  .Rows(i1 + 1).Cells.Add(New TableCell)
-		  If Tbl.Columns(i2).DataType.Name = GetType(Int32).Name Then
-			.Rows(i1 + 1).Cells(i2).HorizontalAlign = HorizontalAlign.Right
+		Dim iCol As Integer
+		For iCol = 0 To Tbl.Columns.Count - 1
+		  .Rows(iRow + 1).Cells.Add(New TableCell)
+		  If Tbl.Columns(iCol).DataType.Name = GetType(Int32).Name Then
+			.Rows(iRow + 1).Cells(iCol).HorizontalAlign = HorizontalAlign.Right
 		  Else
-			.Rows(i1 + 1).Cells(i2).HorizontalAlign = HorizontalAlign.Left
+			.Rows(iRow + 1).Cells(iCol).HorizontalAlign = HorizontalAlign.Left
 		  End If
-		  .Rows(i1 + 1).Cells(i2).Controls.Add(New LiteralControl(HttpUtility.HtmlEncode(CStr(IIf(IsDBNull(Tbl.Rows(i1).Item(i2)), "(null)", Tbl.Rows(i1).Item(i2))))))
+		  .Rows(iRow + 1).Cells(iCol).Controls.Add(New LiteralControl(HttpUtility.HtmlEncode(CStr(IIf(IsDBNull(Tbl.Rows(iRow).Item(iCol)), "(null)", Tbl.Rows(iRow).Item(iCol))))))
 		Next
 		If HasSeqColumn Then
-		  .Rows(i1 + 1).Cells.AddAt(0, New TableCell)
-		  .Rows(i1 + 1).Cells(0).Text = (i1 + 1).ToString
-		  .Rows(i1 + 1).Cells(0).HorizontalAlign = HorizontalAlign.Right
-		  .Rows(i1 + 1).Cells(0).BackColor = FixedBackColor
-		  .Rows(i1 + 1).Cells(0).ForeColor = FixedForeColor
+		  .Rows(iRow + 1).Cells.AddAt(0, New TableCell)
+		  .Rows(iRow + 1).Cells(0).Text = (iRow + 1).ToString
+		  .Rows(iRow + 1).Cells(0).HorizontalAlign = HorizontalAlign.Right
+		  .Rows(iRow + 1).Cells(0).BackColor = FixedBackColor
+		  .Rows(iRow + 1).Cells(0).ForeColor = FixedForeColor
 		End If
 	  Next
 	End With
